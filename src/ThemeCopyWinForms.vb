@@ -20,7 +20,7 @@ Public Class ThemeCopyWinForms
         sourcePath = FindThemeDirectory()
 
         ' FindThemeDirectory returns the folder that holds "Theme", not "Theme" itself, so the
-        ' else branch appends "\Theme". The string "error" means it was not found.
+        ' else branch joins "Theme" onto it. The string "error" means it was not found.
         If sourcePath = "error" Then
             MsgBox("An additional folder is required to complete the installation " & vbCr & _
                    "of the Application Sotfware, but it could not be found on the" & vbCr & _
@@ -62,7 +62,7 @@ Public Class ThemeCopyWinForms
             Loop
         Else
             ' Copy the contents of the found 'Theme' folder to the new location.
-            CopyDirectory(sourcePath & "\Theme", installPath)
+            CopyDirectory(System.IO.Path.Combine(sourcePath, "Theme"), installPath)
         End If
 
 
