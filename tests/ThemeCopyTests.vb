@@ -57,10 +57,14 @@ Public Class ThemeCopyTests
     End Sub
 
     Private Shared Sub AssertSameTree(source As String, copy As String)
-        Dim entries As String() = Directory.GetFileSystemEntries(source, "*", SearchOption.AllDirectories).Select(Function(p) Path.GetRelativePath(source, p)).OrderBy(Function(p) p).ToArray()
-        Assert.Equal(entries, Directory.GetFileSystemEntries(copy, "*", SearchOption.AllDirectories).Select(Function(p) Path.GetRelativePath(copy, p)).OrderBy(Function(p) p).ToArray())
+        Dim entries As String() = Listing(source)
+        Assert.Equal(entries, Listing(copy))
         For Each entry As String In entries.Where(Function(p) File.Exists(Path.Combine(source, p)))
             Assert.Equal(File.ReadAllText(Path.Combine(source, entry)), File.ReadAllText(Path.Combine(copy, entry)))
         Next
     End Sub
+
+    Private Shared Function Listing(root As String) As String()
+        Return Directory.GetFileSystemEntries(root, "*", SearchOption.AllDirectories).Select(Function(p) Path.GetRelativePath(root, p)).OrderBy(Function(p) p).ToArray()
+    End Function
 End Class
