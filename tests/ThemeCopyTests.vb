@@ -4,6 +4,7 @@ Public Class ThemeCopyTests
     Implements IDisposable
 
     Private Const Install As String = "/opt/Portable Hygrometer"
+    Private Const Install32 As String = Install & "/Portable Hygrometer Application Software (32-bit)"
     Private ReadOnly home As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
     Private ReadOnly desktop As String = Path.Combine(home, "Desktop")
 
@@ -17,7 +18,7 @@ Public Class ThemeCopyTests
     Public Sub DesktopThemeIsCopiedInto32BitPath()
         Dim source As String = MakeTheme(desktop, "desktop")
         RunProgram()
-        AssertSameTree(source, Install & "/Portable Hygrometer Application Software (32-bit)/Theme")
+        AssertSameTree(source, Install32 & "/Theme")
     End Sub
 
     <Fact>
@@ -26,7 +27,7 @@ Public Class ThemeCopyTests
         Dim source As String = MakeTheme(desktop, "desktop")
         RunProgram()
         AssertSameTree(source, Path.Combine(folder64, "Theme"))
-        Assert.False(Directory.Exists(Install & "/Portable Hygrometer Application Software (32-bit)"))
+        Assert.False(Directory.Exists(Install32))
     End Sub
 
     <Fact>
@@ -34,7 +35,7 @@ Public Class ThemeCopyTests
         MakeTheme(desktop, "desktop")
         Dim source As String = MakeTheme("/", "drive")
         RunProgram()
-        AssertSameTree(source, Install & "/Portable Hygrometer Application Software (32-bit)/Theme")
+        AssertSameTree(source, Install32 & "/Theme")
     End Sub
 
     Private Shared Function MakeTheme(parent As String, text As String) As String
