@@ -72,8 +72,7 @@ Public Class ThemeCopyWinForms
 
     End Sub
     Private Function ListAllDrives() As String()
-        Dim allDrives() As String = System.IO.Directory.GetLogicalDrives()
-        Return allDrives
+        Return System.IO.Directory.GetLogicalDrives()
     End Function
 
     Private Function FindThemeDirectory() As String
